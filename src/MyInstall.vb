@@ -110,8 +110,8 @@ Imports System.Windows.Forms
             Dim reldirectory As String
             For Each directory In System.IO.Directory.GetDirectories(sourceDir)
                 'calculate directory under source dir
-                reldirPos = directory.LastIndexOf("\")
-                ' The name after the last backslash; for "C:\a\bin", reldirPos is 4 and
+                reldirPos = directory.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
+                ' The name after the last separator; for "C:\a\bin", reldirPos is 4 and
                 ' reldirectory is "bin" (8 - 5 = 3 characters).
                 reldirectory = directory.Substring(reldirPos + 1, directory.Length - (reldirPos + 1))
                 'create the directory if it doesn't exist
@@ -128,7 +128,7 @@ Imports System.Windows.Forms
         Dim relFname As String
         For Each fname In System.IO.Directory.GetFiles(sourceDir)
             'calculate file under source dir
-            filePos = fname.LastIndexOf("\")
+            filePos = fname.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
             relFname = fname.Substring(filePos + 1, fname.Length - (filePos + 1))
 
             Try
