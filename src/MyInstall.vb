@@ -123,6 +123,7 @@ Imports System.Windows.Forms
         End If
 
         'copy all files in the current directory
+        System.IO.Directory.CreateDirectory(destDir)
         Dim fname As String
         Dim filePos As Integer
         Dim relFname As String

@@ -75,11 +75,13 @@ Public Class MyInstallTests
                                     Next
                                 End Sub
         closer.Start()
+        WriteFile(medium, "programas/a.txt", "a")
 
         Install(False)
         closer.Stop()
 
         Assert.Equal(1, warnings)
+        Assert.Equal("a", File.ReadAllText(Path.Combine(target, "programas/a.txt")))
         Assert.True(Directory.Exists(documentsFolder))
     End Sub
 
