@@ -12,26 +12,26 @@ Imports System.Windows.Forms
     Public Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
         'Call base class method
         Try
-            ' A failure in the base install is only shown, not rethrown, so the custom steps below
-            ' still run.
+            ' A failure in the base install is shown, then rethrown so the setup fails and rolls back.
             MyBase.Install(stateSaver)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         End Try
 
         Try
             ' SOURCEDIR and TARGETDIR must be passed as custom action parameters. Copy errors are
-            ' swallowed so the install still goes on.
+            ' rethrown so the setup fails and rolls back.
             Call RecursiveCopyFiles(Me.Context.Parameters("SOURCEDIR") & "\programas\", Me.Context.Parameters("TARGETDIR") & "\programas\", True, True)
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Try
             System.IO.File.Copy(Me.Context.Parameters("SOURCEDIR") & "\interno\hhr\hhr.exe", Me.Context.Parameters("TARGETDIR") & "\hhr.exe", True)
         Catch ex As Exception
-
+            Throw
         End Try
 
         Dim ps As New System.Diagnostics.Process

@@ -56,12 +56,11 @@ Public Class MyInstallTests
     End Sub
 
     <Fact>
-    Public Sub InstallFromAMediumWithoutProgramsOrHhrStillRunsTheDriverAndMakesTheDocumentsFolder()
-        Install(True)
+    Public Sub InstallFailsWhenTheMediumLacksThePrograms()
+        WriteFile(medium, "interno/hhr/hhr.exe", "hhr")
 
-        Assert.Equal("/q /f", File.ReadAllText(driverLog))
-        Assert.False(File.Exists(Path.Combine(target, "hhr.exe")))
-        Assert.True(Directory.Exists(documentsFolder))
+        Assert.ThrowsAny(Of IOException)(Sub() Install(True))
+        Assert.False(File.Exists(driverLog))
     End Sub
 
     <Fact>
@@ -76,6 +75,7 @@ Public Class MyInstallTests
                                 End Sub
         closer.Start()
         WriteFile(medium, "programas/a.txt", "a")
+        WriteFile(medium, "interno/hhr/hhr.exe", "hhr")
 
         Install(False)
         closer.Stop()
