@@ -34,8 +34,6 @@ Imports System.Windows.Forms
             Throw
         End Try
 
-        Dim ps As New System.Diagnostics.Process
-
         Dim otro As New Process
         otro.StartInfo.FileName = Me.Context.Parameters("SOURCEDIR") & "\USB Driver\DPInst.exe"
         otro.StartInfo.Arguments = "/q /f"
