@@ -34,22 +34,22 @@ Imports System.Windows.Forms
             Throw
         End Try
 
-        Dim otro As New Process
-        otro.StartInfo.FileName = Me.Context.Parameters("SOURCEDIR") & "\USB Driver\DPInst.exe"
-        otro.StartInfo.Arguments = "/q /f"
-        otro.StartInfo.WindowStyle = ProcessWindowStyle.Normal
-        otro.StartInfo.CreateNoWindow = False
+        Dim driverInstaller As New Process
+        driverInstaller.StartInfo.FileName = Me.Context.Parameters("SOURCEDIR") & "\USB Driver\DPInst.exe"
+        driverInstaller.StartInfo.Arguments = "/q /f"
+        driverInstaller.StartInfo.WindowStyle = ProcessWindowStyle.Normal
+        driverInstaller.StartInfo.CreateNoWindow = False
 
 
         Try
-            otro.Start()
+            driverInstaller.Start()
             ' Polls until the driver installer exits, pumping messages with DoEvents so the setup
             ' window keeps repainting meanwhile.
-            While Not (otro.HasExited)
+            While Not (driverInstaller.HasExited)
                 Application.DoEvents()
             End While
 
-            If Not (otro.HasExited) Then otro.Kill()
+            If Not (driverInstaller.HasExited) Then driverInstaller.Kill()
 
         Catch ex As Exception
             MsgBox("Se ha producido un error durante la instalación del driver del lector." & vbCrLf & "An error ocurred while installing the driver of the reader", MsgBoxStyle.Exclamation, "ATENCIÓN/WARNING")
