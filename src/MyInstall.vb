@@ -79,8 +79,6 @@ Imports System.Windows.Forms
             ' Errors are swallowed so the uninstall is not aborted.
             Exit Sub
 
-        Finally
-
         End Try
 
     End Sub
