@@ -110,8 +110,6 @@ Imports System.Windows.Forms
                 ' The name after the last separator; for "C:\a\bin", reldirPos is 4 and
                 ' reldirectory is "bin" (8 - 5 = 3 characters).
                 reldirectory = directory.Substring(reldirPos + 1, directory.Length - (reldirPos + 1))
-                'create the directory if it doesn't exist
-                System.IO.Directory.CreateDirectory(destDir & reldirectory)
 
                 'recurse
                 Call RecursiveCopyFiles(directory, destDir & reldirectory, fRecursive, overWrite)
